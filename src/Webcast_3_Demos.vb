@@ -242,7 +242,7 @@ Class Webcast_3_Demos
             acDb.CloseInput(True)
 
         Catch acEx As System.Exception
-            acedoc.WriteMessage(acEx.ToString)
+            acedoc.WriteMessage(acEx.Message)
         End Try
     End Sub
 End Class
