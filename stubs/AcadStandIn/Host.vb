@@ -162,7 +162,8 @@ Namespace AcadStandIn
             If Integer.TryParse(Ask("Item number: "), number) AndAlso number >= 1 AndAlso number <= items.Count Then items(number - 1).PerformClick()
         End Sub
 
-        ''' <summary>DSETTINGS: the modal Drafting Settings window with a tab for each added extension.</summary>
+        ''' <summary>DSETTINGS: the modal Drafting Settings window with a tab for each added extension;
+        ''' OK runs each extension's action, then closes, and Cancel only closes.</summary>
         Private Sub DraftingSettings()
             Dim e As New TabbedDialogEventArgs
             AcadApp.RaiseDisplayingDraftingSettingsDialog(e)
@@ -179,7 +180,8 @@ Namespace AcadStandIn
                 dialog.Controls.AddRange({tabs, ok, cancel})
                 dialog.AcceptButton = ok
                 dialog.CancelButton = cancel
-                If dialog.ShowDialog() = DialogResult.OK Then e.Tabs.ForEach(Sub(added) added.Tab.Action())
+                AddHandler ok.Click, Sub() e.Tabs.ForEach(Sub(added) added.Tab.Action())
+                dialog.ShowDialog()
             End Using
         End Sub
     End Module
