@@ -99,6 +99,9 @@ Class Webcast_3_Demos
 
                 'Add some text
                 Dim acTextObj As DBText = New DBText()
+                ' Defaults come first: they put the text on the current layer, and the layer below
+                ' must not be reset by them.
+                acTextObj.SetDatabaseDefaults()
                 acTextObj.TextString = "Some New Text"
 
                 'Add the new object to the layer by ID
@@ -106,7 +109,6 @@ Class Webcast_3_Demos
 
                 'Setup a few other properties, note this will not override the properties set by the layer
                 acTextObj.Position = New Point3d(7, 7, 0)
-                acTextObj.SetDatabaseDefaults()
 
                 'Write the new text entry to Modelspace
                 Dim bt As BlockTable = tx.GetObject(acdb.BlockTableId, OpenMode.ForRead)
@@ -233,13 +235,14 @@ Class Webcast_3_Demos
         ' throws and only the message is shown.
         Try
             'Create a new database
-            Dim acDb As Database = New Database(True, True)
+            Using acDb As Database = New Database(True, True)
 
-            ' Save the new DWG
-            acDb.SaveAs("c:\temp\a_demoInWebcast.dwg", DwgVersion.AC1024)
+                ' Save the new DWG
+                acDb.SaveAs("c:\temp\a_demoInWebcast.dwg", DwgVersion.AC1024)
 
-            ' Release the file
-            acDb.CloseInput(True)
+                ' Release the file
+                acDb.CloseInput(True)
+            End Using
 
         Catch acEx As System.Exception
             acedoc.WriteMessage(acEx.Message)

@@ -52,15 +52,20 @@ Public Class Webcast_4_Demos
         Dim acDb As Database = AcadApp.DocumentManager.MdiActiveDocument.Database
 
         'Connect to the ObjectAppended Event
+        ' Each handler is removed before it is added, so running the command again attaches it
+        ' only once.
+        RemoveHandler acDb.ObjectAppended, AddressOf objectAppended
         AddHandler acDb.ObjectAppended, AddressOf objectAppended
 
         'Connect to the ObjectErased Event
+        RemoveHandler acDb.ObjectErased, AddressOf objectErased
         AddHandler acDb.ObjectErased, AddressOf objectErased
 
         'Get a reference to the document
         Dim acDoc As Document = AcadApp.DocumentManager.MdiActiveDocument
 
         'Connect to the CommandEnded Event
+        RemoveHandler acDoc.CommandEnded, AddressOf cmdEnded
         AddHandler acDoc.CommandEnded, AddressOf cmdEnded
     End Sub
 

@@ -71,7 +71,6 @@ Public Sub getExtensionDictionaryDemo()
                     Dim idExtDict As ObjectId
                     idExtDict = myEnt.ExtensionDictionary
                     If Not idExtDict.IsNull Then
-                        myEnt.UpgradeOpen()
                         Dim myExtDict As DBDictionary = tr.GetObject(myEnt.ExtensionDictionary, OpenMode.ForRead)
                         ' GetAt throws when there is no CustomData key. The catch below prints
                         ' that exception.

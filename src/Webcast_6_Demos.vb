@@ -19,6 +19,8 @@ Public Sub pointMonitorDemo()
         End If
         'Assign the user control created by the DemoPalette command to m_UserCtrl
         m_UserCtrl = Webcast_4_Demos.m_UserCtrl
+        ' Removed first, so running the command again does not attach the monitor twice.
+        RemoveHandler theEditor.PointMonitor, AddressOf thePointMonitor
         AddHandler theEditor.PointMonitor, AddressOf thePointMonitor
     End Sub
     ' Event handler for tracking user's mouse movements
@@ -78,15 +80,14 @@ Public Sub monitorWithGetPointDemo()
         If Selection.Length <> 0 Then 'New Entities selected ...
             Using tr As Transaction = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
                 Try
-                    ' Only curves convert here. Any other entity throws and ends in the catch.
-                    Dim cEnt As Curve = tr.GetObject(Selection(0).GetObjectIds()(0), OpenMode.ForRead)
-                    Dim idExtDict As ObjectId = cEnt.ExtensionDictionary
+                    ' Only curves have a point at a distance; any other entity is passed over.
+                    Dim cEnt As Curve = TryCast(tr.GetObject(Selection(0).GetObjectIds()(0), OpenMode.ForRead), Curve)
+                    Dim idExtDict As ObjectId = If(cEnt Is Nothing, ObjectId.Null, cEnt.ExtensionDictionary)
                     ' IsValid is false for the null id of an entity without an extension
-                    ' dictionary.
-                    If idExtDict.IsValid Then 'Extension Dictionary has been created, so check for specific Xrecords
+                    ' dictionary. A dictionary without a CustomData key, for example one
+                    ' created by other code, has nothing to draw either.
+                    If idExtDict.IsValid AndAlso CType(tr.GetObject(idExtDict, OpenMode.ForRead), DBDictionary).Contains("CustomData") Then 'Extension Dictionary has been created, so check for specific Xrecords
                         Dim extDict As DBDictionary = tr.GetObject(cEnt.ExtensionDictionary, OpenMode.ForRead)
-                        ' Throws if the dictionary has no CustomData key, for example when it
-                        ' was created by other code.
                         Dim idXrec As ObjectId = extDict.GetAt("CustomData") 'Xrecord is to hold some data that we can use
                         Dim xRec As Xrecord = tr.GetObject(idXrec, OpenMode.ForRead)
                         Dim resBufEnum As ResultBufferEnumerator = xRec.Data.GetEnumerator

@@ -27,7 +27,7 @@ Public Class PaletteAndMonitorTests
     <Fact>
     Public Sub DemoEventsListsAppendedObjectsAndEndedCommandsUntilRemoved()
         Assert.Contains("Run the DemoPalette command first", Run("DemoEvents"))
-        Dim output = Run("demoPalette", "DemoEvents", "demoAddLines", "DemoRemoveEvents", "demoAddLines")
+        Dim output = Run("demoPalette", "DemoEvents", "DemoEvents", "demoAddLines", "DemoRemoveEvents", "demoAddLines")
         Assert.Equal({"Autodesk.AutoCAD.DatabaseServices.Line", "Autodesk.AutoCAD.DatabaseServices.Line"}, Listed)
         Assert.Contains("You ran the command DEMOADDLINES", output)
         Assert.DoesNotContain("You ran the command DEMOREMOVEEVENTS", output)

@@ -269,6 +269,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     End Class
 
     Public Class Database
+        Implements IDisposable
         Friend ReadOnly Objects As New List(Of DBObject)
         Private LastHandle As Integer
         Public ReadOnly Property TransactionManager As New TransactionManager
@@ -317,6 +318,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Public Sub CloseInput(closeFile As Boolean)
+        End Sub
+
+        ''' <summary>Lets the drawing's objects go.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Objects.Clear()
         End Sub
     End Class
 

@@ -15,9 +15,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        ''' <summary>Puts the entity on layer "0" unless a layer is set; the colour stays ByLayer.</summary>
+        ''' <summary>Puts the entity on the current layer, which is always "0" here; the colour stays ByLayer.</summary>
         Public Sub SetDatabaseDefaults()
-            If LayerId.IsNull Then LayerId = HostApplicationServices.WorkingDatabase.LayerTableId.Obj.Entry("0")
+            LayerId = HostApplicationServices.WorkingDatabase.LayerTableId.Obj.Entry("0")
         End Sub
 
         ''' <summary>How far the point lies from what a pick box catches of the entity.</summary>
