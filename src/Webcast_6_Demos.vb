@@ -86,8 +86,8 @@ Public Sub monitorWithGetPointDemo()
                     ' IsValid is false for the null id of an entity without an extension
                     ' dictionary. A dictionary without a CustomData key, for example one
                     ' created by other code, has nothing to draw either.
-                    If idExtDict.IsValid AndAlso CType(tr.GetObject(idExtDict, OpenMode.ForRead), DBDictionary).Contains("CustomData") Then 'Extension Dictionary has been created, so check for specific Xrecords
-                        Dim extDict As DBDictionary = tr.GetObject(cEnt.ExtensionDictionary, OpenMode.ForRead)
+                    Dim extDict As DBDictionary = If(idExtDict.IsValid, tr.GetObject(idExtDict, OpenMode.ForRead), Nothing)
+                    If extDict IsNot Nothing AndAlso extDict.Contains("CustomData") Then 'Extension Dictionary has been created, so check for specific Xrecords
                         Dim idXrec As ObjectId = extDict.GetAt("CustomData") 'Xrecord is to hold some data that we can use
                         Dim xRec As Xrecord = tr.GetObject(idXrec, OpenMode.ForRead)
                         Dim resBufEnum As ResultBufferEnumerator = xRec.Data.GetEnumerator
