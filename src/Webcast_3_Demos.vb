@@ -19,10 +19,10 @@ Class Webcast_3_Demos
     'This command will draw lines in Modelspace and Paperspace
     <CommandMethod("demoAddLines")> Public Shared Sub addLinesDemo()
         'Get a reference to the current document adn database
-        Dim acedoc As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
+        Dim acEd As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
         ' Every command works on the drawing that is active when it runs, reached through its
         ' editor's document.
-        Dim acdb As Database = acedoc.Document.Database
+        Dim acdb As Database = acEd.Document.Database
 
         'Start a transaction within the database
         Using tx As Transaction = acdb.TransactionManager.StartTransaction
@@ -57,7 +57,7 @@ Class Webcast_3_Demos
                 ' Save the new object to the database
                 tx.Commit()
             Catch acEx As System.Exception
-                acedoc.WriteMessage(acEx.ToString)
+                acEd.WriteMessage(acEx.ToString)
             End Try
         End Using
 
@@ -67,8 +67,8 @@ Class Webcast_3_Demos
     'This command will add a new layer and some text
     <CommandMethod("demoAddLayer")> Public Sub addLayerAndTextDemo()
         'Get a reference to the current document adn database
-        Dim acedoc As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
-        Dim acdb As Database = acedoc.Document.Database
+        Dim acEd As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
+        Dim acdb As Database = acEd.Document.Database
 
         'Add a Layer
         Using tx As Transaction = acdb.TransactionManager.StartTransaction
@@ -81,7 +81,7 @@ Class Webcast_3_Demos
                 ' An existing testLayer is reused as it is. Its colour is not reset, and only its
                 ' Id is used below.
                 If acLyrTbl.Has("testLayer") Then
-                    acedoc.WriteMessage("testLayer already exists" & vbCrLf)
+                    acEd.WriteMessage("testLayer already exists" & vbCrLf)
                     acLyrTblRec = tx.GetObject(acLyrTbl("testLayer"), OpenMode.ForWrite)
                 Else
                     ' Adding a record needs the table open for write.
@@ -123,7 +123,7 @@ Class Webcast_3_Demos
                 tx.Commit()
 
             Catch acEx As System.Exception
-                acedoc.WriteMessage(acEx.ToString)
+                acEd.WriteMessage(acEx.ToString)
             End Try
         End Using
     End Sub
@@ -131,8 +131,8 @@ Class Webcast_3_Demos
     'This command will add a block to the database
     <CommandMethod("demoAddBlock")> Public Sub addBlockDemo()
         'Get a reference to the current document adn database
-        Dim acedoc As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
-        Dim acdb As Database = acedoc.Document.Database
+        Dim acEd As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
+        Dim acdb As Database = acEd.Document.Database
 
         'Start a transaction on the database
         Using tx As Transaction = acdb.TransactionManager.StartTransaction
@@ -145,7 +145,7 @@ Class Webcast_3_Demos
                 ' If the block exists, its contents are never changed and Commit is not reached.
                 ' The transaction then aborts on dispose with nothing altered.
                 If bt.Has("testBlock") Then
-                    acedoc.WriteMessage("testBlock already exists" & vbCrLf)
+                    acEd.WriteMessage("testBlock already exists" & vbCrLf)
                 Else
                     'Add a new block record
                     bt.UpgradeOpen()
@@ -177,7 +177,7 @@ Class Webcast_3_Demos
                     tx.Commit()
                 End If
             Catch acEx As System.Exception
-                acedoc.WriteMessage(acEx.ToString)
+                acEd.WriteMessage(acEx.ToString)
             End Try
         End Using
     End Sub
@@ -185,8 +185,8 @@ Class Webcast_3_Demos
     'This command will insert a block reference in the drawing
     <CommandMethod("demoAddBlockRef")> Public Sub addBlockReferenceDemo()
         'Get a reference to the current document adn database
-        Dim acedoc As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
-        Dim acdb As Database = acedoc.Document.Database
+        Dim acEd As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
+        Dim acdb As Database = acEd.Document.Database
 
         Using tx As Transaction = acdb.TransactionManager.StartTransaction
             Try
@@ -202,25 +202,25 @@ Class Webcast_3_Demos
                     Dim myBlockObjId As ObjectId = bt("testBlock")
 
                     'Create a new reference
-                    Dim myBlockRefence As BlockReference = New BlockReference(New Point3d(0, 0, 0), myBlockObjId)
+                    Dim myBlockReference As BlockReference = New BlockReference(New Point3d(0, 0, 0), myBlockObjId)
 
                     'Add the block reference to Modelspace
                     Dim btrModelSpace As BlockTableRecord = tx.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
                     ' The reference is placed at the origin in Model Space with default scale and
                     ' rotation.
-                    btrModelSpace.AppendEntity(myBlockRefence)
+                    btrModelSpace.AppendEntity(myBlockReference)
 
                     'Add the new block refernce to the transaction
-                    tx.AddNewlyCreatedDBObject(myBlockRefence, True)
+                    tx.AddNewlyCreatedDBObject(myBlockReference, True)
                 Else
-                    acedoc.WriteMessage("testBlock does NOT exists" & vbCrLf)
+                    acEd.WriteMessage("testBlock does NOT exists" & vbCrLf)
                 End If
 
                 'Save our work
                 tx.Commit()
 
             Catch acEx As System.Exception
-                acedoc.WriteMessage(acEx.ToString)
+                acEd.WriteMessage(acEx.ToString)
             End Try
         End Using
     End Sub
@@ -228,7 +228,7 @@ Class Webcast_3_Demos
     'This command will create a dwg without ever openeing AutoCAD
     <CommandMethod("demoCreateNewDwg", CommandFlags.Session)> Public Sub createNewDwgDemo()
         'Get a reference to the current document adn database
-        Dim acedoc As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
+        Dim acEd As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
 
         ' Session flag runs the command in application context. The new Database is built with
         ' default contents and is not tied to any open document. If c:\temp does not exist, SaveAs
@@ -245,7 +245,7 @@ Class Webcast_3_Demos
             End Using
 
         Catch acEx As System.Exception
-            acedoc.WriteMessage(acEx.Message)
+            acEd.WriteMessage(acEx.Message)
         End Try
     End Sub
 End Class

@@ -76,8 +76,8 @@ Public Sub getExtensionDictionaryDemo()
                         ' that exception.
                         Dim idXrec As ObjectId = myExtDict.GetAt("CustomData")
                         Dim myXrec As Xrecord = tr.GetObject(idXrec, OpenMode.ForRead)
-                        Dim myResacBuf As ResultBuffer = myXrec.Data
-                        Dim myResBufEnum As ResultBufferEnumerator = myResacBuf.GetEnumerator
+                        Dim myResBuf As ResultBuffer = myXrec.Data
+                        Dim myResBufEnum As ResultBufferEnumerator = myResBuf.GetEnumerator
                         While myResBufEnum.MoveNext
                             'The MoveNext method of the ResultBufferEnumerator moves to the next element and when the buffer has been exhausted returns false
                             edtr.WriteMessage(vbCrLf & "Value in Xrecord is: " & myResBufEnum.Current.Value.ToString & vbCrLf)
