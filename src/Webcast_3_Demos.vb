@@ -163,13 +163,12 @@ Class Webcast_3_Demos
                                   New Vector3d(0, 0, 1), _
                                   New Vector3d(20, 0, 0), _
                                   0.5, _
-                                  0.0, 360 * Math.Atan(1) / 45)
+                                  0.0, 2 * Math.PI)
 
                     'Just like AutoCAD, add in our new Ellipse to our Block using database defaults
                     acEllipse.SetDatabaseDefaults()
                     ' Centre (5,5,0), major axis (20,0,0) gives a major radius of 20, and ratio
-                    ' 0.5 gives a minor radius of 10. The end angle is 360*Atan(1)/45 =
-                    ' 360*(π/4)/45 = 2π, so the arc runs 0 to 2π, a closed ellipse.
+                    ' 0.5 gives a minor radius of 10. The arc runs 0 to 2π, a closed ellipse.
                     btr.AppendEntity(acEllipse)
                     tx.AddNewlyCreatedDBObject(acEllipse, True)
 
