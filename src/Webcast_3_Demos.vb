@@ -14,8 +14,6 @@ Imports AcadApp = Autodesk.AutoCAD.ApplicationServices.Application
 ''' methods.
 ''' </summary>
 Class Webcast_3_Demos
-    Public Sub New()
-    End Sub
     'This command will draw lines in Modelspace and Paperspace
     <CommandMethod("demoAddLines")> Public Shared Sub addLinesDemo()
         'Get a reference to the current document adn database

@@ -71,7 +71,7 @@ Public Sub monitorWithGetPointDemo()
         ' GetPickedEntities has something to return.
         theEditor.TurnForcedPickOn()
         Dim options As New PromptPointOptions("Pick A Point : ")
-        Dim results As PromptPointResult = theEditor.GetPoint(options)
+        theEditor.GetPoint(options)
         'This is a modal command so need to remove the handler before return result
         RemoveHandler theEditor.PointMonitor, AddressOf thePointMonitor_2
     End Sub

@@ -151,7 +151,7 @@ Public Class Webcast_8_Demos
     Public Sub getCustomDraftingSettingDemo()
         Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
 
-        ed.WriteMessage(m_DraftingSetting.ToString())
+        ed.WriteMessage(m_DraftingSetting)
     End Sub
 
 #End Region
