@@ -164,8 +164,6 @@ Public Sub iterateMSpaceDemo()
                 'Model space is its own block table record.  Here we get it from the block table
                 'with BlockTableRecord.ModelSpace as the key
                 Dim bt As BlockTable = tr.GetObject(db.BlockTableId, OpenMode.ForRead)
-                ' BlockTableRecord.ModelSpace is the key for the model space record in the
-                ' block table.
                 Dim blktblrcd As BlockTableRecord = tr.GetObject(bt.Item(BlockTableRecord.ModelSpace), OpenMode.ForRead)
                 'We can now iterate the block table record
                 Dim idEnt As ObjectId = ObjectId.Null
